@@ -264,6 +264,7 @@ NextAdapter2:
 		Else
 			lblIpCount.Text = ""
 		End If
+		objRegKey17.Close()
 	End Sub
 
 	Public Sub AddIpsToAdapter()
@@ -293,9 +294,9 @@ NextAdapter2:
 		If cmbIpsAssignedToAdapter.Items.Count = 0 Then
 			MsgBox("Cannot bind/assign ips to adapter with no existing ips!" & ControlChars.CrLf & "Please select another Network Adapter Name.", MsgBoxStyle.Critical, "Application Error")
 		Else
-			' Leftover line-feed characters from the split are stripped by the Replace chain
-			' below.
-			arrIps1 = txtIpEntryBox.Text.Split(ControlChars.CrLf)
+			' A line ends at CR or LF, so a CR LF pair leaves an empty piece, which the checks
+			' below pass over.
+			arrIps1 = txtIpEntryBox.Text.Split(ControlChars.CrLf.ToCharArray())
 			intItemsProcessed = 0
 			For Each objIp In arrIps1
 				strNDIsIp1 = ""
@@ -358,9 +359,9 @@ NextAdapter2:
 		If cmbIpsAssignedToAdapter.Items.Count = 0 Then
 			MsgBox("Cannot remove ips from adapter with no existing ips!" & ControlChars.CrLf & "Please select another Network Adapter Name.", MsgBoxStyle.Critical, "Application Error")
 		Else
-			' This splits on carriage return only, so each following piece starts with a line
-			' feed, which the Replace chain removes.
-			arrIps2 = txtIpEntryBox.Text.Split(Chr(13))
+			' A line ends at CR or LF, so a CR LF pair leaves an empty piece, which the check
+			' below passes over.
+			arrIps2 = txtIpEntryBox.Text.Split(ControlChars.CrLf.ToCharArray())
 			intItemsProcessed = 0
 			For Each objIp In arrIps2
 				strNDIsIp1 = ""
