@@ -61,6 +61,7 @@ Public Class frmIpMain
 			str = Trim(Convert.ToString(objItem.GetPropertyValue("Caption")))
 			sOSversion = str
 		Next
+		query.Dispose()
 		Return sOSversion
 	End Function
 
@@ -122,6 +123,7 @@ Public Class frmIpMain
 					'Test and see if this is a Net Device
 					objRegKey16 = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath & "\" & TCPAdapterNumbers(NetworkDeviceKey), False)
 					AdapterClass = objRegKey16.GetValue("Class")
+					objRegKey16.Close()
 					If AdapterClass = "Net" Then
 
 						objRegKey17 = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath & "\" & TCPAdapterNumbers(NetworkDeviceKey), False)
@@ -140,6 +142,7 @@ Public Class frmIpMain
 
 							objRegKey18 = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath & "\" & TCPAdapterNumbers(NetworkDeviceKey) & "\" & AdapterKeyNames & "\Connection", False)
 							AdapterDisplayName = CType(objRegKey18.GetValue("Name"), String)
+							objRegKey18.Close()
 							' The display name maps to the instance key used by EnumerateIps2000.
 							' A repeated display name makes Add throw, and the Catch below then
 							' ends the listing.
@@ -149,6 +152,7 @@ Public Class frmIpMain
 NextAdapter:
 
 						Next
+						objRegKey17.Close()
 					Else
 						GoTo NextAdapter2
 					End If
@@ -168,6 +172,7 @@ NextAdapter2:
 		objRegKey17 = Nothing
 		objRegKey16.Close()
 		objRegKey16 = Nothing
+		objRegTCPAdapterList.Close()
 		objRegTCPAdapterList = Nothing
 		TCPAdapterNumbers = Nothing
 	End Sub
@@ -227,6 +232,8 @@ NextAdapter2:
 		Else
 			lblIpCount.Text = ""
 		End If
+		objSearcher.Dispose()
+		objSearcher_2.Dispose()
 	End Sub
 
 	Private Sub EnumerateIps2000(ByVal strAdapterName)
@@ -241,8 +248,10 @@ NextAdapter2:
 
 		strAdapterKeyToQuery = hshAdapterNameTable.Item(strAdapterName)
 		objRegKey17 = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\Interfaces\" & strAdapterKeyToQuery, False)
-		' IPAddress is a multi-string value and comes back as a String array.
-		strIpAddress = objRegKey17.GetValue("IPAddress")
+		' IPAddress is a multi-string value and comes back as a String array. An adapter with no
+		' interface key, or with no static IPAddress value, lists none.
+		strIpAddress = New String() {}
+		If Not objRegKey17 Is Nothing Then strIpAddress = objRegKey17.GetValue("IPAddress", strIpAddress)
 		For Each strTrimmedIP In strIpAddress
 			strTrimmedIP = Trim(Convert.ToString(strTrimmedIP))
 			If StrComp(strTrimmedIP, "") = 0 Then
@@ -264,7 +273,7 @@ NextAdapter2:
 		Else
 			lblIpCount.Text = ""
 		End If
-		objRegKey17.Close()
+		If Not objRegKey17 Is Nothing Then objRegKey17.Close()
 	End Sub
 
 	Public Sub AddIpsToAdapter()

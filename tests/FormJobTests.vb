@@ -102,6 +102,22 @@ Public Class FormJobTests
 		Assert.False(Find("btnRemoveIps").Enabled)
 	End Sub
 
+	' A DHCP adapter has no static IPAddress value; another adapter may have no interface key.
+	<Theory>
+	<InlineData(False)>
+	<InlineData(True)>
+	Public Sub ChoosingAnAdapterWithNoIpAddressValueOrKeyListsNone(ByVal blnNoKey As Boolean)
+		Dim strInterface As String = Path.Combine(strStore, "LocalMachine/system/currentcontrolset/services/tcpip/parameters/interfaces/{9d5e7c31-2f0a-4b8e-a1c6-3e4f5a6b7c8d}")
+		If blnNoKey Then Directory.Delete(strInterface, True) Else File.WriteAllText(Path.Combine(strInterface, "values.xml"), "<values/>")
+		Assert.Null(Start(False))
+
+		Choose("Local Area Connection")
+		Choose("Local Area Connection 2")
+		Assert.Empty(Listed("cmbIpsAssignedToAdapter"))
+		Assert.Equal("", Find("lblIpCount").Text)
+		Assert.False(Find("txtIpEntryBox").Enabled)
+	End Sub
+
 	<Fact>
 	Public Sub TypingEnablesAddAndRemoveAndClearingDisablesThem()
 		Assert.Null(Start(True))
