@@ -95,15 +95,15 @@ Public Class frmIpMain
 		Dim AdapterInstance As Integer
 		Dim NetworkDeviceKey As Integer
 		Dim TCPAdapterDisplayKey As Integer
-		Dim AdapterKeyNames As String
-		Dim TCPAdapterNumbers As Object
+		Dim AdapterKeyName As String
+		Dim NetworkDeviceKeyNames As Object
 		Dim AdapterInstanceNumbers As Object
 		Dim AdapterClass As String
 		Dim AdapterDisplayName As String      ' Net adapter name used by the user
-		Dim objRegKey16 As RegistryKey
-		Dim objRegKey17 As RegistryKey
-		Dim objRegKey18 As RegistryKey
-		Dim objRegTCPAdapterList As RegistryKey
+		Dim objRegNetworkDeviceKey As RegistryKey
+		Dim objRegAdapterInstanceList As RegistryKey
+		Dim objRegConnectionKey As RegistryKey
+		Dim objRegNetworkDeviceList As RegistryKey
 		Dim NetworkDeviceKeyPath As String = "SYSTEM\CurrentControlSet\Control\Network"
 
 		' Cleared first so that a second load does not fail on duplicate keys.
@@ -111,48 +111,48 @@ Public Class frmIpMain
 
 		Try
 			' Enumerate Network Devices that have the {4D........} tag in the key name
-			objRegTCPAdapterList = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath, False)
+			objRegNetworkDeviceList = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath, False)
 
-			TCPAdapterNumbers = objRegTCPAdapterList.GetSubKeyNames()
+			NetworkDeviceKeyNames = objRegNetworkDeviceList.GetSubKeyNames()
 
 			' CheckDescriptions key value to determine installed Net Adapters
-			For NetworkDeviceKey = 0 To UBound(TCPAdapterNumbers)
+			For NetworkDeviceKey = 0 To UBound(NetworkDeviceKeyNames)
 				' This ensures only the {4D36E972-E325-11CE-BFC1-08002BE10318} keys are returned.
-				If InStr(TCPAdapterNumbers(NetworkDeviceKey), "{") Then
+				If InStr(NetworkDeviceKeyNames(NetworkDeviceKey), "{") Then
 
 					'Test and see if this is a Net Device
-					objRegKey16 = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath & "\" & TCPAdapterNumbers(NetworkDeviceKey), False)
-					AdapterClass = objRegKey16.GetValue("Class")
-					objRegKey16.Close()
+					objRegNetworkDeviceKey = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath & "\" & NetworkDeviceKeyNames(NetworkDeviceKey), False)
+					AdapterClass = objRegNetworkDeviceKey.GetValue("Class")
+					objRegNetworkDeviceKey.Close()
 					If AdapterClass = "Net" Then
 
-						objRegKey17 = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath & "\" & TCPAdapterNumbers(NetworkDeviceKey), False)
+						objRegAdapterInstanceList = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath & "\" & NetworkDeviceKeyNames(NetworkDeviceKey), False)
 
-						AdapterInstanceNumbers = objRegKey17.GetSubKeyNames()
+						AdapterInstanceNumbers = objRegAdapterInstanceList.GetSubKeyNames()
 
-						' The ubound value for AdapterNumbers determines how many Net Devices are installed.
+						' The ubound value for AdapterInstanceNumbers determines how many Net Devices are installed.
 						For AdapterInstance = 0 To UBound(AdapterInstanceNumbers)
 
-							AdapterKeyNames = AdapterInstanceNumbers(AdapterInstance)
+							AdapterKeyName = AdapterInstanceNumbers(AdapterInstance)
 
 							' This Key is ignored when enumerating through the installed adapter descriptions.
-							If AdapterKeyNames = "Descriptions" Then
+							If AdapterKeyName = "Descriptions" Then
 								GoTo NextAdapter
 							End If
 
-							objRegKey18 = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath & "\" & TCPAdapterNumbers(NetworkDeviceKey) & "\" & AdapterKeyNames & "\Connection", False)
-							AdapterDisplayName = CType(objRegKey18.GetValue("Name"), String)
-							objRegKey18.Close()
+							objRegConnectionKey = Registry.LocalMachine.OpenSubKey(NetworkDeviceKeyPath & "\" & NetworkDeviceKeyNames(NetworkDeviceKey) & "\" & AdapterKeyName & "\Connection", False)
+							AdapterDisplayName = CType(objRegConnectionKey.GetValue("Name"), String)
+							objRegConnectionKey.Close()
 							' The display name maps to the instance key used by EnumerateIps2000.
 							' A repeated display name makes Add throw, and the Catch below then
 							' ends the listing.
-							hshAdapterNameTable.Add(AdapterDisplayName, AdapterKeyNames)
+							hshAdapterNameTable.Add(AdapterDisplayName, AdapterKeyName)
 							cmbAdapters.Items.Add(AdapterDisplayName)
 
 NextAdapter:
 
 						Next
-						objRegKey17.Close()
+						objRegAdapterInstanceList.Close()
 					Else
 						GoTo NextAdapter2
 					End If
@@ -167,14 +167,14 @@ NextAdapter2:
 
 		NetworkDeviceKey = Nothing
 
-		objRegKey18.Close()
-		objRegKey17.Close()
-		objRegKey17 = Nothing
-		objRegKey16.Close()
-		objRegKey16 = Nothing
-		objRegTCPAdapterList.Close()
-		objRegTCPAdapterList = Nothing
-		TCPAdapterNumbers = Nothing
+		objRegConnectionKey.Close()
+		objRegAdapterInstanceList.Close()
+		objRegAdapterInstanceList = Nothing
+		objRegNetworkDeviceKey.Close()
+		objRegNetworkDeviceKey = Nothing
+		objRegNetworkDeviceList.Close()
+		objRegNetworkDeviceList = Nothing
+		NetworkDeviceKeyNames = Nothing
 	End Sub
 
 	Private Sub EnumerateIps2003(ByVal strAdapterName)
@@ -240,18 +240,18 @@ NextAdapter2:
 		Dim strIpAddress As Object
 		Dim strTrimmedIP As String
 		Dim intIPnumber As Integer
-		Dim objRegKey17 As RegistryKey
+		Dim objRegInterfaceKey As RegistryKey
 		Dim strAdapterKeyToQuery As String
 		Dim intIpCount As Integer
 
 		cmbIpsAssignedToAdapter.Items.Clear()
 
 		strAdapterKeyToQuery = hshAdapterNameTable.Item(strAdapterName)
-		objRegKey17 = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\Interfaces\" & strAdapterKeyToQuery, False)
+		objRegInterfaceKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\Interfaces\" & strAdapterKeyToQuery, False)
 		' IPAddress is a multi-string value and comes back as a String array. An adapter with no
 		' interface key, or with no static IPAddress value, lists none.
 		strIpAddress = New String() {}
-		If Not objRegKey17 Is Nothing Then strIpAddress = objRegKey17.GetValue("IPAddress", strIpAddress)
+		If Not objRegInterfaceKey Is Nothing Then strIpAddress = objRegInterfaceKey.GetValue("IPAddress", strIpAddress)
 		For Each strTrimmedIP In strIpAddress
 			strTrimmedIP = Trim(Convert.ToString(strTrimmedIP))
 			If StrComp(strTrimmedIP, "") = 0 Then
@@ -273,7 +273,7 @@ NextAdapter2:
 		Else
 			lblIpCount.Text = ""
 		End If
-		If Not objRegKey17 Is Nothing Then objRegKey17.Close()
+		If Not objRegInterfaceKey Is Nothing Then objRegInterfaceKey.Close()
 	End Sub
 
 	Public Sub AddIpsToAdapter()
