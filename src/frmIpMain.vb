@@ -49,7 +49,6 @@ Public Class frmIpMain
 	Public Function GetOSVersion()
 		Dim query As New ManagementObjectSearcher
 		Dim objItem As Object
-		Dim str As String
 		Dim objMgmt As New ObjectQuery
 		Dim sOSversion As String
 
@@ -58,8 +57,7 @@ Public Class frmIpMain
 
 		' If several rows come back, the last caption is the one returned.
 		For Each objItem In query.Get()
-			str = Trim(Convert.ToString(objItem.GetPropertyValue("Caption")))
-			sOSversion = str
+			sOSversion = Trim(Convert.ToString(objItem.GetPropertyValue("Caption")))
 		Next
 		query.Dispose()
 		Return sOSversion
@@ -94,7 +92,6 @@ Public Class frmIpMain
 	Private Sub DispNetAdapters2000()
 		Dim AdapterInstance As Integer
 		Dim NetworkDeviceKey As Integer
-		Dim TCPAdapterDisplayKey As Integer
 		Dim AdapterKeyName As String
 		Dim NetworkDeviceKeyNames As Object
 		Dim AdapterInstanceNumbers As Object
@@ -184,13 +181,10 @@ NextAdapter2:
 		Dim objSearcher_2 As New ManagementObjectSearcher
 		Dim objMgmt_2 As New ObjectQuery
 		Dim intAdapterIndex As Integer
-		Dim arrIPs As Array
 		Dim strIpAddress As String
 		Dim strTrimmedIP As String
 		Dim intIPnumber As Integer
 		Dim intIpCount As Integer
-		Dim strMsg As String
-		Dim intIPsCount As Integer
 
 		cmbIpsAssignedToAdapter.Items.Clear()
 
@@ -207,7 +201,6 @@ NextAdapter2:
 		objSearcher_2.Query = objMgmt_2
 
 		For Each objItem In objSearcher_2.Get()
-			arrIPs = objItem.GetPropertyValue("IPAddress")
 			' Only a null IPAddress gives "" here. A filled array converts to its type name, so it
 			' always goes on to the loop.
 			strTrimmedIP = Trim(Convert.ToString(objItem.GetPropertyValue("IPAddress")))
@@ -284,8 +277,6 @@ NextAdapter2:
 		Dim strNDIsIp1 As String
 		Dim strNDIsIp2 As String
 		Dim intItemsProcessed As Integer
-		Dim intPbrCounter1 As Integer
-		Dim intPbrCounter2 As Integer
 
 		pbrWorking.Visible = True
 		' Maximum is the number of IPs already bound, not the number of pasted lines, and the
@@ -310,8 +301,6 @@ NextAdapter2:
 			For Each objIp In arrIps1
 				strNDIsIp1 = ""
 				strNDIsIp2 = ""
-				intPbrCounter1 = 0
-				intPbrCounter2 = 0
 				arrIps2 = Split(objIp, "/")
 				strNDIsIp1 = Replace(Replace(Replace(Replace(Trim(arrIps2(0)), vbTab, ""), " ", ""), ControlChars.CrLf, ""), ControlChars.Lf, "")
 				strNDIsIp2 = Replace(Replace(Replace(Replace(Trim(arrIps2(1)), vbTab, ""), " ", ""), ControlChars.CrLf, ""), ControlChars.Lf, "")
@@ -359,7 +348,6 @@ NextAdapter2:
 		Dim arrIps2 As String()
 		Dim strNDIsIp1 As String
 		Dim intItemsProcessed As Integer
-		Dim intPbrCounter1 As Integer
 
 		pbrWorking.Visible = True
 		pbrWorking.Maximum = cmbIpsAssignedToAdapter.Items.Count
@@ -374,7 +362,6 @@ NextAdapter2:
 			intItemsProcessed = 0
 			For Each objIp In arrIps2
 				strNDIsIp1 = ""
-				intPbrCounter1 = 0
 				' Only the address part is used, so the same address/mask list pasted for adding
 				' can be pasted again to remove.
 				arrIps1 = Split(objIp, "/")
