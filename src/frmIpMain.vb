@@ -178,8 +178,8 @@ NextAdapter2:
 		Dim objItem As Object
 		Dim objSearcher As New ManagementObjectSearcher
 		Dim objMgmt As New ObjectQuery
-		Dim objSearcher_2 As New ManagementObjectSearcher
-		Dim objMgmt_2 As New ObjectQuery
+		Dim objConfigSearcher As New ManagementObjectSearcher
+		Dim objConfigMgmt As New ObjectQuery
 		Dim intAdapterIndex As Integer
 		Dim strIpAddress As String
 		Dim strTrimmedIP As String
@@ -197,10 +197,10 @@ NextAdapter2:
 			' If several adapters match, the last index wins. If none match, it stays 0.
 			intAdapterIndex = CType(Trim(objItem.GetPropertyValue("Index")), Integer)
 		Next
-		objMgmt_2.QueryString = "select IPAddress from Win32_NetworkAdapterConfiguration where Index=" & intAdapterIndex
-		objSearcher_2.Query = objMgmt_2
+		objConfigMgmt.QueryString = "select IPAddress from Win32_NetworkAdapterConfiguration where Index=" & intAdapterIndex
+		objConfigSearcher.Query = objConfigMgmt
 
-		For Each objItem In objSearcher_2.Get()
+		For Each objItem In objConfigSearcher.Get()
 			' Only a null IPAddress gives "" here. A filled array converts to its type name, so it
 			' always goes on to the loop.
 			strTrimmedIP = Trim(Convert.ToString(objItem.GetPropertyValue("IPAddress")))
@@ -226,7 +226,7 @@ NextAdapter2:
 			lblIpCount.Text = ""
 		End If
 		objSearcher.Dispose()
-		objSearcher_2.Dispose()
+		objConfigSearcher.Dispose()
 	End Sub
 
 	Private Sub EnumerateIps2000(ByVal strAdapterName)
